@@ -1,0 +1,4 @@
+Public Class frmInitializing
+
+
+End Class
