@@ -57,7 +57,7 @@ ByVal nIcons As Integer) As Integer
     ''' Imported by ordinal 62 with Unicode marshalling, so the StringBuilder is passed as a
     ''' wide-character buffer of nMaxFile characters.
     ''' </summary>
-    Public Declare Unicode Function PickIconDlg Lib "shell32.dll" Alias "#62" (ByVal hwndOwner As IntPtr, ByVal lpstrFile As Text.StringBuilder, ByVal nMaxFile As Integer, ByRef lpdwIconIndex As Integer) As Integer
+    Public Declare Unicode Function PickIconDlg Lib "shell32.dll" Alias "#62" (ByVal hwndOwner As IntPtr, ByVal lpstrFile As System.Text.StringBuilder, ByVal nMaxFile As Integer, ByRef lpdwIconIndex As Integer) As Integer
 
     Public Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As Integer) As Integer
 
