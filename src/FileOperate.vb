@@ -106,8 +106,8 @@ Public Class FileOperate
         If Not Directory.Exists(DsintedPath) Then Directory.CreateDirectory(DsintedPath)
         Application.DoEvents()
 
-        If SourcePath.EndsWith("\") Then SourcePath.Remove(SourcePath.Length - 1, 1)
-        If DsintedPath.EndsWith("\") Then DsintedPath.Remove(DsintedPath.Length - 1, 1)
+        If SourcePath.EndsWith("\") Then SourcePath = SourcePath.Remove(SourcePath.Length - 1, 1)
+        If DsintedPath.EndsWith("\") Then DsintedPath = DsintedPath.Remove(DsintedPath.Length - 1, 1)
 
         With SHFileOp
 
@@ -146,8 +146,8 @@ Public Class FileOperate
         If Not Directory.Exists(DsintedPath) Then Directory.CreateDirectory(DsintedPath)
         Application.DoEvents()
 
-        If SourcePath.EndsWith("\") Then SourcePath.Remove(SourcePath.Length - 1, 1)
-        If DsintedPath.EndsWith("\") Then DsintedPath.Remove(DsintedPath.Length - 1, 1)
+        If SourcePath.EndsWith("\") Then SourcePath = SourcePath.Remove(SourcePath.Length - 1, 1)
+        If DsintedPath.EndsWith("\") Then DsintedPath = DsintedPath.Remove(DsintedPath.Length - 1, 1)
 
         With SHFileOp
 

@@ -22,7 +22,7 @@ Public Class ParseFilePath
     ''' the file path. In the rundll32 branch, a match decides whether the extracted path is
     ''' returned as is or searched for on PATH.
     ''' </summary>
-    Private Shared regexFile As String = "[\w\\:\.\]*\.[xeplmcim]{3}"
+    Private Shared regexFile As String = "[\w\\:\.]*\.[xeplmcim]{3}"
     Public Shared Function GetFileImagePathFromCommandLine(ByVal strValue As String) As String
         If strValue <> "" Then
             If strValue.Contains("~") Then
