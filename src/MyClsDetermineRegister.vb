@@ -127,7 +127,7 @@ Public Class MyClsDetermineRegister
 
         Private EncryptedLetter As String
 
-        Private strCryptMatrix(97) As String
+        Private strCryptMatrix(119) As String
 
         Public Sub New(ByVal strCodeWord As String, ByVal TopFourVersionInclude_v As String)
             CodeWord = EncryptCode("℃" + TopFourVersionInclude_v + strCodeWord)
