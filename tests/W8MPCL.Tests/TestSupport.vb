@@ -22,15 +22,16 @@ Friend Module TestSupport
     End Function
 
     ''' <summary>
-    ''' Runs action on this thread; every modal window it opens meanwhile is handed to answer,
+    ''' Runs action on this thread; each modal window it opens meanwhile is handed to answer,
     ''' which must close or hide it.
     ''' </summary>
     Public Sub AnswerModals(ByVal answer As Action(Of Form), ByVal action As Action)
         Dim timer As New Timer With {.Interval = 200}
+        ' Only the newest modal window is answered, and outside the tick, since answering may open
+        ' another one (a message box over a dialog) with a message loop of its own.
         AddHandler timer.Tick, Sub()
-                                   For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If open.Visible AndAlso open.Modal Then answer(open)
-                                   Next
+                                   Dim open As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible AndAlso f.Modal)
+                                   If open IsNot Nothing Then open.BeginInvoke(answer, open)
                                End Sub
         timer.Start()
         Try
