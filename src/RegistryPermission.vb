@@ -439,7 +439,7 @@ Public Class RegistryPermission
 #Region "Backup Restore"
     ''' <summary>
     ''' Rcv is the mode letter appended to -s: "f" by default and "r" when Recursive is True. For
-    ''' example, Recursive with perm.txt produces the argument text -sr "perm.txt after the quoted
+    ''' example, Recursive with perm.txt produces the argument text -sr "perm.txt" after the quoted
     ''' key.
     ''' </summary>
     Public Shared Function BackupKeyPermission(RegistryKey As String, BackupTXTFileName As String, Optional Recursive As Boolean = False) As Boolean
@@ -449,7 +449,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName)
+            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName & """")
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -479,7 +479,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName)
+            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName & """")
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited

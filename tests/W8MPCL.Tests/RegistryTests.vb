@@ -156,4 +156,12 @@ Public Class RegistryPermissionTests
         Assert.False(RegistryPermission.SetUserControlPermission("Users", Missing, True))
         Assert.False(RegistryPermission.SetKeyReadOnly(Missing))
     End Sub
+
+    <Fact>
+    Public Sub BackupKeyPermissionWritesTheKeysLine()
+        Dim file As String = Path.Combine(TempFolder(), "regacl.txt")
+        Assert.True(RegistryPermission.SetToSystemOwener(KeyName))
+        Assert.True(RegistryPermission.BackupKeyPermission(KeyName, file))
+        Assert.Contains(IO.File.ReadAllLines(file), Function(l) l.StartsWith(KeyName & vbTab & "SYSTEM" & vbTab, StringComparison.OrdinalIgnoreCase))
+    End Sub
 End Class
