@@ -25,17 +25,18 @@ Public Class BackupRestoreRegistryKey
             ' ----- Remove un-necessary sub-keys from array list
             Dim Key As String, FirstSubKey As String
 
-            ' Sorting puts a key before the keys it prefixes, so one pass drops keys already
-            ' covered; e.g. HKCU\Soft, HKCU\Soft\X, HKCU\Tools keeps HKCU\Soft and HKCU\Tools.
+            ' Sorting puts a key before its sub-keys, so one pass drops keys already covered;
+            ' e.g. HKCU\Soft, HKCU\Soft\X, HKCU\SoftX keeps HKCU\Soft and HKCU\SoftX.
             ALBackupKeys.Sort()
             Key = ALBackupKeys(0).ToString
             FirstSubKey = ALBackupKeys(0).ToString
             ALFullBackupKeys.Add(ALBackupKeys(0))
             For Index1 = 1 To (ALBackupKeys.Count - 1)
                 Key = ALBackupKeys(Index1).ToString
-                ' This is a plain text prefix test against the last kept key, whose regedit export
-                ' already includes its sub-keys.
-                If Not Key.StartsWith(FirstSubKey) Then
+                ' A key is left out when it is the last kept key or lies under it, since that key's
+                ' regedit export already includes its sub-keys; the trailing backslash keeps a
+                ' sibling such as HKCU\SoftX from passing for a sub-key of HKCU\Soft.
+                If Not (Key & "\").StartsWith(FirstSubKey & "\") Then
                     ALFullBackupKeys.Add(Key)
                     FirstSubKey = Key
                 End If
@@ -57,8 +58,12 @@ Public Class BackupRestoreRegistryKey
             ' ----- Backup full registry keys
             Dim Line As String
             For Index1 = 0 To ALFullBackupKeys.Count - 1
-                ' DoEvents lets the form repaint between the blocking steps.
-                Call ExportRegKey(TempRegFile, ALFullBackupKeys(Index1).ToString)
+                ' DoEvents lets the form repaint between the blocking steps. A failed export ends
+                ' the backup with False, as the temp file then holds an earlier key's export.
+                If Not ExportRegKey(TempRegFile, ALFullBackupKeys(Index1).ToString) Then
+                    StrmWrtr.Close()
+                    Return False
+                End If
                 Application.DoEvents()
 
                 ' ----- Read temp registry backup file & write to actual backup file
@@ -94,6 +99,7 @@ Public Class BackupRestoreRegistryKey
     ' *********************************
     Public Shared Function ExportRegKey(ByVal RegFile As String, Optional ByVal ExportRegistryKey As String = "", Optional ByVal BackupWholeRegistry As Boolean = False) As Boolean
         Dim Proc As New Process
+        Dim Exported As Boolean
 
         Try
             With Proc
@@ -108,12 +114,12 @@ Public Class BackupRestoreRegistryKey
                     .StartInfo.Arguments = "/E """ & RegFile & """"
                 End If
                 .Start()
-                ' Waits at most ten seconds, then returns True whether or not regedit finished, so
-                ' True means only that the process started.
-                Call .WaitForExit(10 * 1000)
+                ' Waits at most ten seconds; True only when regedit finished within them and
+                ' reports success.
+                Exported = .WaitForExit(10 * 1000) AndAlso .ExitCode = 0
                 .Close()
             End With
-            Return True
+            Return Exported
         Catch ex As Exception
             Return False
         End Try

@@ -3,8 +3,8 @@ Imports Microsoft.Win32
 Public Class RegistryKeyRename
     ''' <summary>
     ''' Copies the value under NewValueName, into NewKeyName if given or else the same key, then
-    ''' deletes the original; if the name and key are unchanged, that delete removes the value just
-    ''' written.
+    ''' deletes the original, unless the name (in any case) and the key are unchanged and the copy
+    ''' is the original itself.
     ''' </summary>
     Public Shared Function MoveValueName(ByVal MainKey As Microsoft.Win32.RegistryKey, ByVal KeyName As String, ByVal ValueName As String, ByVal NewValueName As String, Optional ByVal NewKeyName As String = "") As Boolean
         Try
@@ -19,13 +19,19 @@ Public Class RegistryKeyRename
             If NewKeyName <> "" Then
                 ' CreateSubKey opens NewKeyName if it already exists, so a value of the same name
                 ' there is overwritten.
-                MainKey.CreateSubKey(NewKeyName).SetValue(NewValueName, kval, ktyp)
+                Using newSubKey As RegistryKey = MainKey.CreateSubKey(NewKeyName)
+                    newSubKey.SetValue(NewValueName, kval, ktyp)
+                End Using
             Else
                 oldSubKey.SetValue(NewValueName, kval, ktyp)
             End If
 
             ' Delete key 
-            Call oldSubKey.DeleteValue(ValueName)
+            ' A value written over itself (the same name in any case, in the same key) is kept.
+            If Not (String.Equals(NewValueName, ValueName, StringComparison.OrdinalIgnoreCase) AndAlso (NewKeyName = "" OrElse String.Equals(NewKeyName, KeyName, StringComparison.OrdinalIgnoreCase))) Then
+                Call oldSubKey.DeleteValue(ValueName)
+            End If
+            oldSubKey.Close()
 
             Return True
         Catch ex As Exception
@@ -49,7 +55,10 @@ GetFalse:
             Dim kval As Object = oldSubKey.GetValue(ValueName)
             Dim ktyp As RegistryValueKind = oldSubKey.GetValueKind(ValueName)
 
-            MainKey.CreateSubKey(NewKeyName).SetValue(ValueName, kval, ktyp)
+            Using newSubKey As RegistryKey = MainKey.CreateSubKey(NewKeyName)
+                newSubKey.SetValue(ValueName, kval, ktyp)
+            End Using
+            oldSubKey.Close()
 
             Return True
         Catch ex As Exception
@@ -74,12 +83,15 @@ GetFalse:
         Catch ex As Exception
 GoTo GetFalse
         End Try
-' This cleanup runs outside the Try, so an exception from deleting the partial copy, for instance
-' when it was never created, reaches the caller instead of False.
+' This cleanup runs outside the Try, so it has a handler of its own: the partial copy may never
+' have been created, and the caller gets False either way.
 GetFalse:
         ' delete the new key, since we do not need it, 
         ' it will only contain a partial copy from the failure
-        MainKey.DeleteSubKeyTree(newSubKeyName)
+        Try
+            MainKey.DeleteSubKeyTree(newSubKeyName)
+        Catch ex As Exception
+        End Try
         Return False
     End Function
 
@@ -91,7 +103,10 @@ GetFalse:
         ' create new key in dest
         Dim destinationKey As RegistryKey = MainKey.CreateSubKey(newKeyName)
         ' open the source key (we may need to do some exception handling here)
-        RecurseCopyKey(MainKey.OpenSubKey(keyNameToCopy), destinationKey)
+        Dim sourceKey As RegistryKey = MainKey.OpenSubKey(keyNameToCopy)
+        RecurseCopyKey(sourceKey, destinationKey)
+        sourceKey.Close()
+        destinationKey.Close()
         ' CopyKey has no handler, so failures propagate and it returns True only on success; a
         ' missing source makes the recursion fail on Nothing.
         Return True
@@ -129,6 +144,8 @@ GetFalse:
             Dim dk1 As RegistryKey = destinationKey.CreateSubKey(keyName)
             ' the recursive call to copy sub keys and their values
             RecurseCopyKey(sk1, dk1)
+            sk1.Close()
+            dk1.Close()
         Next
     End Sub
 End Class

@@ -37,6 +37,7 @@ Public Class RegistryPermission
         End Try
         If rs Is Nothing Then Return False
         Dim rss As RegistrySecurity = rs.GetAccessControl
+        rs.Close()
         ' Explicit and inherited rules are both scanned, for every account and for Allow and Deny
         ' rules alike, so a single rule mentioning FullControl or Delete is enough for True.
         For Each rule As RegistryAccessRule In rss.GetAccessRules(True, True, GetType(System.Security.Principal.NTAccount))
@@ -77,6 +78,7 @@ Public Class RegistryPermission
         End Try
         If rs Is Nothing Then Return False
         Dim rss As RegistrySecurity = rs.GetAccessControl
+        rs.Close()
         For Each rule As RegistryAccessRule In rss.GetAccessRules(True, True, GetType(System.Security.Principal.NTAccount))
             If rule.RegistryRights.ToString.ToLower.Contains("fullcontrol") OrElse rule.RegistryRights.ToString.ToLower.Contains("delete") Then
                 Return True
@@ -220,10 +222,9 @@ Public Class RegistryPermission
                 End If
 
             Else
-                ' With Deny set, permissions are only stripped and nothing is granted. This branch
-                ' always falls through to Return False, whatever the helper returned.
-                RemoveAllPermissions(key & "\" & SubKey)
-                Exit Try
+                ' With Deny set, permissions are only stripped and nothing is granted; the result is
+                ' that of the stripping.
+                Return RemoveAllPermissions(key & "\" & SubKey)
             End If
         Catch ex As Exception
 
@@ -255,8 +256,7 @@ Public Class RegistryPermission
                     Return False
                 End If
             Else
-                RemoveAllPermissions(RegistryKey)
-                Exit Try
+                Return RemoveAllPermissions(RegistryKey)
             End If
         Catch ex As Exception
 
@@ -265,7 +265,8 @@ Public Class RegistryPermission
     End Function
     ''' <summary>
     ''' Makes a single helper run without setting ownership first. It grants ":f" when FullControl
-    ''' is True and ":r" otherwise, with the account name placed after -g.
+    ''' is True and ":r" otherwise, with the account name placed after -g and quoted with the grant,
+    ''' so that a name with spaces stays one argument.
     ''' </summary>
     Public Shared Function SetUserControlPermission(AccountName As String, RegistryKey As String, FullControl As Boolean) As Boolean
         RegistryKey = ReturnSimpleKey(RegistryKey)
@@ -273,9 +274,9 @@ Public Class RegistryPermission
             Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
             SetProcessFileName(ps)
             If FullControl Then
-                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g " & AccountName & ":f")
+                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g """ & AccountName & ":f""")
             Else
-                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g " & AccountName & ":r")
+                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g """ & AccountName & ":r""")
             End If
             Application.DoEvents()
             ps.Start()
@@ -427,6 +428,7 @@ Public Class RegistryPermission
             If ps.ExitCode = 0 Then
                 ps.Close()
             Else
+                ps.Close()
                 Return False
             End If
             Return True
@@ -469,8 +471,9 @@ Public Class RegistryPermission
     End Function
 
     ''' <summary>
-    ''' Builds the -s mode argument from Recursive ("f" or "r") followed by the file name, after the
-    ''' normalised key, and treats only exit code 0 as success.
+    ''' Reads back a file written by BackupKeyPermission: the -l mode argument ("f", or "r" to take
+    ''' the sub-keys' entries too) is followed by the file name, after the normalised key. Only exit
+    ''' code 0 counts as success.
     ''' </summary>
     Public Shared Function RestoreKeyPermissionFromBackup(RegistryKey As String, BackupTXTFileName As String, Optional Recursive As Boolean = False) As Boolean
         RegistryKey = ReturnSimpleKey(RegistryKey)
@@ -479,7 +482,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName & """")
+            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -l" & Rcv & " """ & BackupTXTFileName & """")
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited

@@ -7,6 +7,7 @@
 '   +d   inherit again                                  stop inheriting
 '   -r   -d / +d also on every sub-key  -s             silent
 '   -sf file / -sr file   write the key's entries (with -sr, its sub-keys' too) to the file
+'   -lf file / -lr file   read them back from such a file (with -lr, the sub-keys' too)
 ' Exit code 0 on success, 2 for a missing key, 87 for a switch it does not know.
 
 Module RegOwner
@@ -57,6 +58,14 @@ Module RegOwner
                 Case "-sf", "-sr"
                     store.Save(argument, keyName, args(i) = "-sr")
                     Return 0
+                Case "-lf", "-lr"
+                    For Each pair In AclStore.Load(argument).Records
+                        If String.Equals(pair.Key, keyName, StringComparison.OrdinalIgnoreCase) OrElse
+                            (args(i) = "-lr" AndAlso pair.Key.StartsWith(keyName & "\", StringComparison.OrdinalIgnoreCase)) Then
+                            store.Records(pair.Key) = pair.Value
+                        End If
+                    Next
+                    i += 1
                 Case Else
                     Console.Error.WriteLine("Unknown switch " & args(i))
                     Return 87

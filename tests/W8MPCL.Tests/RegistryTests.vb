@@ -37,16 +37,19 @@ Public Class RegistryBackupTests
         Using key = FreshTestKey()
             key.CreateSubKey("A\Inner").SetValue("v", "inner")
             key.CreateSubKey("B").SetValue("v", "b")
+            key.CreateSubKey("AB").SetValue("v", "ab")
         End Using
         Dim file As String = Path.Combine(TempFolder(), "backup.reg")
 
-        Assert.True(Backup(BackupRestoreRegistryKey.EnumBackupType.BackupToNew, file, KeyName & "\B", KeyName & "\A\Inner", KeyName & "\A"))
+        Assert.True(Backup(BackupRestoreRegistryKey.EnumBackupType.BackupToNew, file, KeyName & "\B", KeyName & "\A\Inner", KeyName & "\A", KeyName & "\AB"))
 
         Dim lines = IO.File.ReadAllLines(file)
         Assert.Equal("Windows Registry Editor Version 5.00", lines(0))
         ' Mono's registry reports sub-key names in lower case.
         Assert.Equal(1, lines.Count(Function(l) l.ToLower = ("[" & KeyName & "\A\Inner]").ToLower))
         Assert.Contains("[" & KeyName & "\B]", lines)
+        ' A sibling whose name begins with a kept key's name is no sub-key of it.
+        Assert.Contains("[" & KeyName & "\AB]", lines)
     End Sub
 
     <Fact>
@@ -66,8 +69,11 @@ Public Class RegistryBackupTests
     End Sub
 
     <Fact>
-    Public Sub BackupOfNoKeysFails()
+    Public Sub BackupOfNoKeysOrAMissingKeyFails()
         Assert.False(Backup(BackupRestoreRegistryKey.EnumBackupType.BackupToNew, Path.Combine(TempFolder(), "none.reg")))
+        ' The missing key's export fails after the first key's; its temp file is not taken again.
+        FreshTestKey().CreateSubKey("A").Dispose()
+        Assert.False(Backup(BackupRestoreRegistryKey.EnumBackupType.BackupToNew, Path.Combine(TempFolder(), "missing.reg"), KeyName & "\A", KeyName & "\Missing"))
     End Sub
 End Class
 
@@ -81,6 +87,8 @@ Public Class RegistryKeyRenameTests
             Assert.True(RegistryKeyRename.MoveValueName(key, "", "Old", "New"))
             Assert.True(RegistryKeyRename.MoveValueName(key, "", "Other", "Moved", "Target"))
             Assert.False(RegistryKeyRename.MoveValueName(key, "", "Missing", "Any"))
+            ' Moved onto itself, the value stays.
+            Assert.True(RegistryKeyRename.MoveValueName(key, "", "New", "New"))
 
             Assert.Equal({"New"}, key.GetValueNames())
             Assert.Equal(RegistryValueKind.DWord, key.GetValueKind("New"))
@@ -116,6 +124,15 @@ Public Class RegistryKeyRenameTests
     End Sub
 
     <Fact>
+    Public Sub RenameSubKeyThatCannotCreateTheNewKeyFails()
+        FreshTestKey().CreateSubKey("Src").Dispose()
+        Using readOnlyKey = Registry.CurrentUser.OpenSubKey(TestKeyPath)
+            Assert.False(RegistryKeyRename.RenameSubKey(readOnlyKey, "Src", "Dest"))
+            Assert.NotNull(readOnlyKey.OpenSubKey("Src"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopyKeyOfAMissingKeyThrows()
         Using key = FreshTestKey()
             Assert.ThrowsAny(Of Exception)(Function() RegistryKeyRename.CopyKey(key, "Missing", "Copy"))
@@ -146,9 +163,10 @@ Public Class RegistryPermissionTests
     Public Sub PermissionCallsSucceedOnlyOnAnExistingKey()
         Assert.True(RegistryPermission.ChangeRegistrKeyPermission(Registry.CurrentUser, TestKeyPath))
         Assert.True(RegistryPermission.ChangeRegistrKeyPermission(KeyName))
-        ' With Deny the permissions are only stripped, and the call reports False.
-        Assert.False(RegistryPermission.ChangeRegistrKeyPermission(KeyName, True))
+        ' With Deny the permissions are only stripped.
+        Assert.True(RegistryPermission.ChangeRegistrKeyPermission(KeyName, True))
         Assert.True(RegistryPermission.SetUserControlPermission("Users", KeyName, False))
+        Assert.True(RegistryPermission.SetUserControlPermission("Power Users", KeyName, True))
         Assert.True(RegistryPermission.RemoveAllPermissions(KeyName))
         Assert.True(RegistryPermission.RestoreKeyPermission(KeyName))
         Assert.True(RegistryPermission.SetKeyReadOnly(KeyName))
@@ -158,10 +176,16 @@ Public Class RegistryPermissionTests
     End Sub
 
     <Fact>
-    Public Sub BackupKeyPermissionWritesTheKeysLine()
-        Dim file As String = Path.Combine(TempFolder(), "regacl.txt")
+    Public Sub BackupKeyPermissionWritesTheKeysLineAndRestoreReadsItBack()
+        Dim file As String = Path.Combine(TempFolder(), "regacl.txt"), again As String = Path.Combine(TempFolder(), "again.txt")
+        Dim ownedBySystem As Predicate(Of String) = Function(l) l.StartsWith(KeyName & vbTab & "SYSTEM" & vbTab, StringComparison.OrdinalIgnoreCase)
         Assert.True(RegistryPermission.SetToSystemOwener(KeyName))
         Assert.True(RegistryPermission.BackupKeyPermission(KeyName, file))
-        Assert.Contains(IO.File.ReadAllLines(file), Function(l) l.StartsWith(KeyName & vbTab & "SYSTEM" & vbTab, StringComparison.OrdinalIgnoreCase))
+        Assert.Contains(IO.File.ReadAllLines(file), ownedBySystem)
+
+        Assert.True(RegistryPermission.SetToAdminOwener(KeyName))
+        Assert.True(RegistryPermission.RestoreKeyPermissionFromBackup(KeyName, file))
+        Assert.True(RegistryPermission.BackupKeyPermission(KeyName, again))
+        Assert.Contains(IO.File.ReadAllLines(again), ownedBySystem)
     End Sub
 End Class
