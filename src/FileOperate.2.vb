@@ -28,10 +28,10 @@ Public Class FileOperate
 
 #Region "API实现函数"
     ''' <summary>
-    ''' sFile is ByRef, so the caller's variable also gets the trailing backslash.
+    ''' sFile is ByRef, so the caller's variable also gets the null that ends the list of paths.
     ''' </summary>
     Public Shared Function ShellDirectDelete(ByRef sFile As String, Optional ShowProgress As Boolean = True) As Short
-        sFile &= "\"
+        sFile &= ChrW(0)
         fileOp.AnyOperationsAborted = True
         fileOp.Operation = FO_DELETE
         fileOp.From = sFile
@@ -45,7 +45,7 @@ Public Class FileOperate
         Return SHFileOperation(fileOp)
     End Function
     Public Shared Function ShellDelToRecycled(ByRef sFile As String, Optional ShowProgress As Boolean = True) As Short
-        sFile &= "\"
+        sFile &= ChrW(0)
         fileOp.AnyOperationsAborted = True
         fileOp.Operation = FO_DELETE
         fileOp.From = sFile
@@ -69,12 +69,12 @@ Public Class FileOperate
         fileOp.AnyOperationsAborted = True
         fileOp.Operation = FO_MOVE
         If MoveEntireDir Then
-            fileOp.From = SourcePath & "\"
+            fileOp.From = SourcePath & ChrW(0)
         Else
             ' With the wildcard, only the folder's contents are moved into the destination.
-            fileOp.From = SourcePath & "\*"
+            fileOp.From = SourcePath & "\*" & ChrW(0)
         End If
-        fileOp.To = DsintedPath
+        fileOp.To = DsintedPath & ChrW(0)
         If ShowProgress Then
             fileOp.Flags = FOF_NOCONFIRMATION Or FOF_NOERRORUI
         Else
@@ -90,12 +90,12 @@ Public Class FileOperate
         fileOp.AnyOperationsAborted = True
         fileOp.Operation = FO_COPY
         If CopyEntireDir Then
-            fileOp.From = SourcePath & "\"
+            fileOp.From = SourcePath & ChrW(0)
         Else
             ' With the wildcard, only the folder's contents are copied into the destination.
-            fileOp.From = SourcePath & "\*"
+            fileOp.From = SourcePath & "\*" & ChrW(0)
         End If
-        fileOp.To = DsintedPath
+        fileOp.To = DsintedPath & ChrW(0)
         If ShowProgress Then
             fileOp.Flags = FOF_NOCONFIRMATION Or FOF_NOERRORUI
         Else

@@ -123,7 +123,7 @@ Public Class FileOperate
                 .pFrom = SourcePath & "\*" & ChrW(0)
             End If
 
-            .pTo = DsintedPath
+            .pTo = DsintedPath & ChrW(0)
 
             If ShowProgress Then
                 .fFlags = FOF_NOCONFIRMATION + FOF_NOERRORUI
@@ -161,7 +161,7 @@ Public Class FileOperate
                 .pFrom = SourcePath & "\*" & ChrW(0)
             End If
 
-            .pTo = DsintedPath
+            .pTo = DsintedPath & ChrW(0)
 
             If ShowProgress Then
                 .fFlags = FOF_NOCONFIRMATION + FOF_NOERRORUI

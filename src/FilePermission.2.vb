@@ -14,13 +14,16 @@ Public Class FilePermission
         ' The path is read as a directory, and there is no Try here, so a failing lookup throws to
         ' the caller.
         Dim dSecurity As Security.AccessControl.DirectorySecurity = IO.Directory.GetAccessControl(FileFolderName, Security.AccessControl.AccessControlSections.All)
-        ' Checks both explicit and inherited rules, resolved to account names.
-        For Each fAcl As Security.AccessControl.FileSystemAccessRule In dSecurity.GetAccessRules(True, True, GetType(System.Security.Principal.NTAccount))
+        Dim user As System.Security.Principal.WindowsIdentity = System.Security.Principal.WindowsIdentity.GetCurrent()
+        ' Checks both explicit and inherited rules, resolved to security identifiers.
+        For Each fAcl As Security.AccessControl.FileSystemAccessRule In dSecurity.GetAccessRules(True, True, GetType(System.Security.Principal.SecurityIdentifier))
             ' This compares the enum's text, so a rule counts only if its rights are exactly
             ' Modify plus Synchronize, or exactly FullControl. Any other combination, even a
-            ' broader one, is ignored.
-            If (fAcl.FileSystemRights.ToString.ToLower = "modify, synchronize") OrElse (fAcl.FileSystemRights.ToString.ToLower = "fullcontrol") Then
-                Return True
+            ' broader one, is ignored. Only rules for the current user or its groups count, and
+            ' the first of them decides: a Deny rule, listed before the Allow rules, gives False.
+            If ((fAcl.FileSystemRights.ToString.ToLower = "modify, synchronize") OrElse (fAcl.FileSystemRights.ToString.ToLower = "fullcontrol")) AndAlso
+                (fAcl.IdentityReference.Equals(user.User) OrElse user.Groups.Contains(fAcl.IdentityReference)) Then
+                Return fAcl.AccessControlType = Security.AccessControl.AccessControlType.Allow
             End If
         Next
         Return False
@@ -189,7 +192,7 @@ tryLast:
             End If
 
 
-            pProc.StartInfo.Arguments = "/a """ + FileFolderName + """ /e /d Administrators" + permission + " /T"
+            pProc.StartInfo.Arguments = "/a """ + FileFolderName + """ /e /d Administrators:" + permission + " /T"
 
             Application.DoEvents()
             pProc.Start()
@@ -220,6 +223,7 @@ tryLast:
             If pProc.ExitCode = 0 Then
                 pProc.Close()
             Else
+                pProc.Close()
                 Return False
             End If
 

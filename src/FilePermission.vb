@@ -16,18 +16,21 @@ Public Class FilePermission
     End Sub
 
     ''' <summary>
-    ''' Returns True as soon as any rule on the item matches, inherited rules included, and False if
-    ''' none do.
+    ''' The first rule on the item, inherited rules included, that matches and names the current
+    ''' user or one of its groups decides: True for an Allow rule, False for a Deny rule, which
+    ''' comes first in the list. False if none do.
     ''' </summary>
     Public Shared Function CanDeleteFileFolder(ByVal FileFolderName As String) As Boolean
         Dim folderAcl As DirectorySecurity = Directory.GetAccessControl(FileFolderName, AccessControlSections.All)
+        Dim CurrentUser As WindowsIdentity = WindowsIdentity.GetCurrent()
 
-        For Each accessRule As FileSystemAccessRule In folderAcl.GetAccessRules(True, True, GetType(Security.Principal.NTAccount))
+        For Each accessRule As FileSystemAccessRule In folderAcl.GetAccessRules(True, True, GetType(SecurityIdentifier))
             ' The comparison is on the enum's text, so a rule matches only if its rights are
             ' exactly one of these two values. A rule that combines several flags renders as a
             ' comma-separated list and is skipped.
-            If accessRule.FileSystemRights.ToString.ToLower = "deletesubdirectoriesandfiles" OrElse accessRule.FileSystemRights.ToString.ToLower = "fullcontrol" Then
-                Return True
+            If (accessRule.FileSystemRights.ToString.ToLower = "deletesubdirectoriesandfiles" OrElse accessRule.FileSystemRights.ToString.ToLower = "fullcontrol") AndAlso
+                (accessRule.IdentityReference.Equals(CurrentUser.User) OrElse CurrentUser.Groups.Contains(accessRule.IdentityReference)) Then
+                Return accessRule.AccessControlType = AccessControlType.Allow
             End If
         Next
         Return False
@@ -36,8 +39,8 @@ Public Class FilePermission
     ''' <summary>
     ''' Uses one Process object for up to three tool runs here and two more inside
     ''' RemoveFileFolderAllPermissions. The order is: take ownership, strip the grants of two broad
-    ''' groups, then grant Users full access. Any failing step stops the chain, and the method
-    ''' returns False.
+    ''' groups, then grant Users full access; with Deny the chain ends after the stripping, whose
+    ''' result is returned. Any failing step stops the chain, and the method returns False.
     ''' </summary>
     Public Shared Function ChangeFilePermission(ByVal FileOrDirectoryName As String, Optional ByVal Deny As Boolean = False) As Boolean
         Dim FileProcess As New Process
@@ -60,6 +63,7 @@ Public Class FilePermission
                 FileProcess.Close()
                 Return False
             End If
+            FileProcess.Close()
             If Deny = False Then
                 If RemoveFileFolderAllPermissions(FileOrDirectoryName) Then
                     ' Reuses the same Process and StartInfo for another run and changes only
@@ -78,9 +82,8 @@ Public Class FilePermission
                     End If
                 End If
             Else
-                ' Only the removal runs here. Its result isn't kept, and control reaches the final
-                ' Return False either way.
-                RemoveFileFolderAllPermissions(FileOrDirectoryName)
+                ' Only the removal runs here, and its result is the method's.
+                Return RemoveFileFolderAllPermissions(FileOrDirectoryName)
             End If
         Catch ex As Exception
 
@@ -134,8 +137,8 @@ Public Class FilePermission
 
     ''' <summary>
     ''' Makes four runs whose order matters. Administrators get the grant first, then the current
-    ''' user and Users are denied the same rights, and ownership goes to Administrators last. A
-    ''' failure part way through leaves the earlier steps applied.
+    ''' user and Users are denied writing (and deleting, unless CanDeleted), and ownership goes to
+    ''' Administrators last. A failure part way through leaves the earlier steps applied.
     ''' </summary>
     Public Shared Function SetFileFolderReadOnly(ByVal FileFolderName As String, Optional ByVal CanExcuted As Boolean = True, Optional ByVal CanDeleted As Boolean = False) As Boolean
         Dim UserName As String = System.Environment.UserDomainName + "\" + System.Environment.UserName
@@ -144,13 +147,17 @@ Public Class FilePermission
         SetProcessFileName(ICaclsPro)
 
         ' Example: the defaults give "(OI)(CI)RX"; CanExcuted False with CanDeleted True gives
-        ' "(OI)(CI)RD"; both True give "(OI)(CI)RXD".
+        ' "(OI)(CI)RD"; both True give "(OI)(CI)RXD". The denied rights are "(OI)(CI)WD" by
+        ' default and "(OI)(CI)W" with CanDeleted.
         Dim InheritenceSwitchArg As String = "(OI)(CI)R"
+        Dim DenySwitchArg As String = "(OI)(CI)W"
         If CanExcuted = True Then
             InheritenceSwitchArg = InheritenceSwitchArg + "X"
         End If
         If CanDeleted = True Then
             InheritenceSwitchArg = InheritenceSwitchArg + "D"
+        Else
+            DenySwitchArg = DenySwitchArg + "D"
         End If
         Try
             ' With the defaults the argument becomes "path" /T /C /grant:r
@@ -168,9 +175,8 @@ Public Class FilePermission
                 ICaclsPro.Close()
             End If
 
-            ' Denies the same rights string that Administrators were just granted, so the grant
-            ' and the deny always cover the same letters.
-            ICaclsPro.StartInfo.Arguments = """" + FileFolderName + """ /T /C /deny """ + UserName + ":" + InheritenceSwitchArg + """"
+            ' Denies writing, and deleting unless CanDeleted, so the item stays readable.
+            ICaclsPro.StartInfo.Arguments = """" + FileFolderName + """ /T /C /deny """ + UserName + ":" + DenySwitchArg + """"
             Application.DoEvents()
             ICaclsPro.Start()
             Do Until ICaclsPro.HasExited
@@ -183,7 +189,7 @@ Public Class FilePermission
                 ICaclsPro.Close()
             End If
 
-            ICaclsPro.StartInfo.Arguments = """" + FileFolderName + """ /T /C /deny ""Users:" + InheritenceSwitchArg + """"
+            ICaclsPro.StartInfo.Arguments = """" + FileFolderName + """ /T /C /deny ""Users:" + DenySwitchArg + """"
             Application.DoEvents()
             ICaclsPro.Start()
             Do Until ICaclsPro.HasExited
@@ -196,7 +202,6 @@ Public Class FilePermission
                 ICaclsPro.Close()
             End If
 
-            ' This last run skips Close on failure, unlike the three before it.
             ICaclsPro.StartInfo.Arguments = """" + FileFolderName + """ /setowner Administrators /T /C"
             Application.DoEvents()
             ICaclsPro.Start()
@@ -204,6 +209,7 @@ Public Class FilePermission
                 Application.DoEvents()
             Loop
             If ICaclsPro.ExitCode <> 0 Then
+                ICaclsPro.Close()
                 Return False
             Else
                 ICaclsPro.Close()
@@ -264,8 +270,9 @@ Public Class FilePermission
     End Function
 
     ''' <summary>
-    ''' Saves the item's permissions to a text file with the /save switch. It takes the same
-    ''' file-name and Recursive parameters as RestoreFileFolderPermissionFromBackup.
+    ''' Saves the item's permissions to a text file with the /save switch, which the file name
+    ''' follows. It takes the same file-name and Recursive parameters as
+    ''' RestoreFileFolderPermissionFromBackup.
     ''' </summary>
     Public Shared Function BackupFileFolderPermission(ByVal FileFolderName As String, ByVal BackupTXTFileName As String, Optional ByVal Recursive As Boolean = False) As Boolean
         ' Keeps its trailing space so the argument string is spaced correctly whether this is
@@ -280,9 +287,9 @@ Public Class FilePermission
 
 
         Try
-            ' Example: Recursive True gives "dir" /save /T /C "acl.txt"; False gives "dir" /save
-            ' /C "acl.txt".
-            FileProcess.StartInfo.Arguments = """" + FileFolderName + """ /save " + RecursiveSwitchArg + "/C """ + BackupTXTFileName + """"
+            ' Example: Recursive True gives "dir" /save "acl.txt" /T /C; False gives "dir" /save
+            ' "acl.txt" /C.
+            FileProcess.StartInfo.Arguments = """" + FileFolderName + """ /save """ + BackupTXTFileName + """ " + RecursiveSwitchArg + "/C"
             Application.DoEvents()
             FileProcess.Start()
             Do Until FileProcess.HasExited
@@ -303,8 +310,9 @@ Public Class FilePermission
     End Function
 
     ''' <summary>
-    ''' Builds its arguments exactly like BackupFileFolderPermission, with /restore in place of
-    ''' /save.
+    ''' Builds its arguments like BackupFileFolderPermission, with /restore in place of /save, but
+    ''' without /T, which /restore does not take: a file saved with Recursive already holds the
+    ''' entries of the items below, so Recursive changes nothing here.
     ''' </summary>
     Public Shared Function RestoreFileFolderPermissionFromBackup(ByVal FileFolderName As String, ByVal BackupTXTFileName As String, Optional ByVal Recursive As Boolean = False) As Boolean
         Dim RecursiveSwitchArg As String = ""
@@ -316,8 +324,8 @@ Public Class FilePermission
         SetProcessFileName(FileProcess)
 
         Try
-            ' Example: Recursive True gives "dir" /restore /T /C "acl.txt".
-            FileProcess.StartInfo.Arguments = """" + FileFolderName + """ /restore " + RecursiveSwitchArg + "/C """ + BackupTXTFileName + """"
+            ' Example: "dir" /restore "acl.txt" /C.
+            FileProcess.StartInfo.Arguments = """" + FileFolderName + """ /restore """ + BackupTXTFileName + """ /C"
             Application.DoEvents()
             FileProcess.Start()
             Do Until FileProcess.HasExited

@@ -3,9 +3,10 @@ Public Class ParseFilePath
     ''' <summary>
     ''' Built once, when the class is first used, from the PATHEXT in effect then. Later changes to
     ''' PATHEXT, including those made by CheckFixEnvironmentVariablesPathAndEXT, don't reach this
-    ''' pattern.
+    ''' pattern. The extensions lose their dots, which the pattern writes before them, and match in
+    ''' any case, since the command line is lowercased; the folders may run from a drive down.
     ''' </summary>
-    Private Shared x64ProgramPathRegExExtract As String = "[a-zA-Z0-9 _\-\.]+\\[a-zA-Z0-9 _\-\(\)\.]+\.(" + [String].Join("|", GetPATHEXT.ToArray) + ")\b"
+    Private Shared x64ProgramPathRegExExtract As String = "(?i)[a-zA-Z0-9 _\-\(\)\.:\\]+\\[a-zA-Z0-9 _\-\(\)\.]+\.(" + [String].Join("|", GetPATHEXT.ToArray).Replace(".", "") + ")\b"
     Public Declare Auto Function GetLongPathName Lib "kernel32.dll" (ByVal lpszShortPath As String, ByVal lpszLongPath As StringBuilder, ByVal cchBuffer As Integer) As Integer
     Public Shared Function GetFileImagePathFromCommandLine(strValue As String) As String
         If Not strValue = "" Then
@@ -36,8 +37,8 @@ Public Class ParseFilePath
                 If strValue.ToLower.Contains("rundll32.exe") Then
                     strValue = ExtractDLLFromRundll32(strValue)
                     If Not strValue = "" Then
-                        ' A result shaped like "folder\file.ext" is taken as the path. A bare file
-                        ' name is looked up on PATH instead.
+                        ' A result shaped like "folder\file.ext" or "c:\folder\file.ext" is taken as
+                        ' the path. A bare file name is looked up on PATH instead.
                         Dim ExtractedFilePath = Trim(System.Text.RegularExpressions.Regex.Match(strValue, x64ProgramPathRegExExtract).ToString())
                         If Not ExtractedFilePath = "" Then
                             Return strValue
@@ -75,8 +76,8 @@ Public Class ParseFilePath
             Catch ex As Exception
             End Try
             Try
-                If strValue.ToLower.StartsWith("caspol") AndAlso IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToString + "\Microsoft.NET\Framework\v4.0.30319\caspol.exe") Then
-                    strValue = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToString + "\Microsoft.NET\Framework\v4.0.30319\caspol.exe"
+                If strValue.ToLower.StartsWith("caspol") AndAlso IO.File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Windows).ToString + "\Microsoft.NET\Framework\v4.0.30319\caspol.exe") Then
+                    strValue = Environment.GetFolderPath(Environment.SpecialFolder.Windows).ToString + "\Microsoft.NET\Framework\v4.0.30319\caspol.exe"
                     Return strValue
                 End If
             Catch ex As Exception
@@ -155,8 +156,8 @@ Public Class ParseFilePath
                         strSplitComma = Trim(strSplitComma.Replace("""", ""))
                     End If
                     If strSplitComma.StartsWith("system32") Then
-                        ' GetParentDirectory returns the root of the Windows drive.
-                        strSplitComma = GetParentDirectory()(0) + strSplitComma
+                        ' The parent of the system folder is the Windows folder, e.g. C:\Windows.
+                        strSplitComma = IO.Directory.GetParent(Environment.SystemDirectory).ToString + "\" + strSplitComma
                     End If
                     If Not strSplitComma.Contains(".dll") Then
                         strSplitComma = strSplitComma + ".dll"
@@ -220,7 +221,8 @@ Public Class ParseFilePath
     ''' <summary>
     ''' Writes machine-level variables, so it needs rights to change them. Any failure is swallowed.
     ''' In each chain, only the first missing entry in the listed order is added per call. The
-    ''' machine target leaves this process's own environment unchanged.
+    ''' machine target leaves this process's own environment unchanged. A missing Path entry is put
+    ''' in front of the machine's own Path value, as stored.
     ''' </summary>
     Public Shared Sub CheckFixEnvironmentVariablesPathAndEXT()
         Dim arayListPath = New ArrayList
@@ -244,15 +246,19 @@ Public Class ParseFilePath
 
         'Check default path of system32
         Try
+            ' The process's PATH also holds the user's entries, expanded, so the machine's value is
+            ' read from the registry unexpanded and written back as an expandable string, with the
+            ' missing entry placed in front.
+            Dim environmentKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", True)
+            Dim machinePath As String = environmentKey.GetValue("Path", "", Microsoft.Win32.RegistryValueOptions.DoNotExpandEnvironmentNames).ToString
             If Not arayListPath.Contains(Environment.ExpandEnvironmentVariables("%SystemRoot%\system32").ToLower) Then
-                ' The new value is the process's PATH as read above, with the missing entry placed
-                ' in front.
-                Environment.SetEnvironmentVariable("Path", "%systemroot%\system32;" + strCurrentPath, EnvironmentVariableTarget.Machine)
+                environmentKey.SetValue("Path", "%systemroot%\system32;" + machinePath, Microsoft.Win32.RegistryValueKind.ExpandString)
             ElseIf Not arayListPath.Contains(Environment.ExpandEnvironmentVariables("%SystemRoot%").ToLower) Then
-                Environment.SetEnvironmentVariable("Path", "%systemroot%;" + strCurrentPath, EnvironmentVariableTarget.Machine)
+                environmentKey.SetValue("Path", "%systemroot%;" + machinePath, Microsoft.Win32.RegistryValueKind.ExpandString)
             ElseIf Not arayListPath.Contains(Environment.ExpandEnvironmentVariables("%SystemRoot%\System32\Wbem").ToLower) Then
-                Environment.SetEnvironmentVariable("Path", "%systemroot%\System32\Wbem;" + strCurrentPath, EnvironmentVariableTarget.Machine)
+                environmentKey.SetValue("Path", "%systemroot%\System32\Wbem;" + machinePath, Microsoft.Win32.RegistryValueKind.ExpandString)
             End If
+            environmentKey.Close()
         Catch ex As Exception
 
         End Try

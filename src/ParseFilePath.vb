@@ -182,10 +182,10 @@ Public Class ParseFilePath
                     If dllfilereturn.Contains("""") Then
                         dllfilereturn = Trim(dllfilereturn.Replace("""", ""))
                     End If
-                    ' GetSystemRoot returns a drive root such as "C:\", so index 0 is its first
-                    ' character.
+                    ' GetSystemRoot returns a drive root such as "C:\", so without its backslash it
+                    ' gives the drive, "C:".
                     If dllfilereturn.StartsWith("\") Then
-                        dllfilereturn = GetSystemRoot()(0) & dllfilereturn
+                        dllfilereturn = GetSystemRoot().TrimEnd("\"c) & dllfilereturn
                     End If
                     If Not dllfilereturn.Contains(".") Then
                         dllfilereturn = dllfilereturn & "\"
@@ -255,7 +255,8 @@ Public Class ParseFilePath
 
     ''' <summary>
     ''' Reads the process PATH and PATHEXT and writes at most one missing entry for each back at
-    ''' machine scope. Each ElseIf chain stops at the first missing item, so restoring several
+    ''' machine scope; a missing PATH entry is put in front of the machine's own Path value, as
+    ''' stored. Each ElseIf chain stops at the first missing item, so restoring several
     ''' missing items takes several calls. Any failure, including missing rights to write machine
     ''' variables, is swallowed.
     ''' </summary>
@@ -278,16 +279,21 @@ Public Class ParseFilePath
         End Try
 
         Try
+            ' The process PATH also holds the user's entries, expanded, so the machine's value is
+            ' read from the registry unexpanded and written back as an expandable string.
+            Dim regSysEnv As RegistryKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Session Manager\Environment", True)
+            Dim strMachinePath As String = regSysEnv.GetValue("Path", "", RegistryValueOptions.DoNotExpandEnvironmentNames).ToString
             If Not alstPathEnv.Contains(System.Environment.ExpandEnvironmentVariables("%SystemRoot%\System32").ToLower) Then
-                ' The missing folder is prepended in its unexpanded %...% form, while strPath
-                ' keeps its original case. For example, a PATH of "C:\Windows;C:\" becomes
-                ' "%SystemRoot%\System32;C:\Windows;C:\".
-                Environment.SetEnvironmentVariable("path", "%SystemRoot%\System32;" & strPath, EnvironmentVariableTarget.Machine)
+                ' The missing folder is prepended in its unexpanded %...% form. For example, a
+                ' machine Path of "%SystemRoot%;C:\" becomes
+                ' "%SystemRoot%\System32;%SystemRoot%;C:\".
+                regSysEnv.SetValue("Path", "%SystemRoot%\System32;" & strMachinePath, RegistryValueKind.ExpandString)
             ElseIf Not alstPathEnv.Contains(System.Environment.ExpandEnvironmentVariables("%SystemRoot%").ToLower) Then
-                Environment.SetEnvironmentVariable("path", "%SystemRoot%;" & strPath, EnvironmentVariableTarget.Machine)
+                regSysEnv.SetValue("Path", "%SystemRoot%;" & strMachinePath, RegistryValueKind.ExpandString)
             ElseIf Not alstPathEnv.Contains(System.Environment.ExpandEnvironmentVariables("%SystemDrive%\").ToLower) Then
-                Environment.SetEnvironmentVariable("path", "%SystemDrive%\;" & strPath, EnvironmentVariableTarget.Machine)
+                regSysEnv.SetValue("Path", "%SystemDrive%\;" & strMachinePath, RegistryValueKind.ExpandString)
             End If
+            regSysEnv.Close()
         Catch
         End Try
 

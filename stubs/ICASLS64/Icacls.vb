@@ -2,7 +2,7 @@
 ' Tools32\ and Tools64\. Windows ACLs are not here, so it keeps each path's owner and entries in a
 ' store of its own (AclStore) and takes only the switches FilePermission passes:
 '   "path" /setowner owner | /grant[:r] "account:perm" | /deny "account:perm" | /remove:g account
-'          | /reset | /save "file" | /restore "file", each with /T and /C allowed.
+'          | /reset | /save "file", each with /T and /C allowed | /restore "file" with /C alone.
 ' Exit code 0 on success, 2 for a path that does not exist, 87 for a switch it does not know.
 
 Module Icacls
@@ -20,16 +20,11 @@ Module Icacls
         For Each arg As String In args
             switches.Add(arg.ToLower)
         Next
-        ' /save and /restore name the backup file last, after /T and /C.
-        Dim backupFile As String = args(args.Length - 1)
-        If switches.Contains("/save") Then
-            store.Save(backupFile, target, switches.Contains("/t"))
-            Return 0
-        ElseIf switches.Contains("/restore") Then
-            For Each pair In AclStore.Load(backupFile).Records
-                store.Records(pair.Key) = pair.Value
-            Next
-            switches.Clear()
+        ' /save and /restore take the backup file right after them; /restore has no /T.
+        Dim saveFile As String = Nothing
+        If switches.Contains("/restore") AndAlso switches.Contains("/t") Then
+            Console.Error.WriteLine("Invalid parameter ""/T""")
+            Return 87
         End If
         Dim i As Integer = 1
         While i < switches.Count
@@ -39,10 +34,16 @@ Module Icacls
                 Case "/t", "/c"
                 Case "/reset"
                     record.Entries.Clear()
-                Case "/setowner", "/grant", "/grant:r", "/deny", "/remove:g"
+                Case "/setowner", "/grant", "/grant:r", "/deny", "/remove:g", "/save", "/restore"
                     If argument Is Nothing Then Return 87
                     i += 1
                     Select Case switch
+                        Case "/save"
+                            saveFile = argument
+                        Case "/restore"
+                            For Each pair In AclStore.Load(argument).Records
+                                store.Records(pair.Key) = pair.Value
+                            Next
                         Case "/setowner"
                             record.Owner = argument
                         Case "/grant", "/deny"
@@ -60,7 +61,11 @@ Module Icacls
             End Select
             i += 1
         End While
-        store.Save(storeFile)
+        If saveFile IsNot Nothing Then
+            store.Save(saveFile, target, switches.Contains("/t"))
+        Else
+            store.Save(storeFile)
+        End If
         Return 0
     End Function
 

@@ -13,8 +13,8 @@ Public Class FilePermissionTests
         Assert.True(FilePermission.ChangeFilePermission(Folder))
         Assert.True(FilePermission.SetFileFolderReadOnly(Folder, True, True))
         Assert.True(FilePermission.RestoreFileFolderPermission(Folder))
-        ' With Deny the grants are only removed, and the call reports False.
-        Assert.False(FilePermission.ChangeFilePermission(Folder, True))
+        ' With Deny the grants are only removed.
+        Assert.True(FilePermission.ChangeFilePermission(Folder, True))
         Assert.False(FilePermission.ChangeFilePermission(Missing))
         Assert.False(FilePermission.SetFileFolderReadOnly(Missing))
         Assert.False(FilePermission.RestoreFileFolderPermission(Missing))
@@ -27,6 +27,8 @@ Public Class FilePermissionTests
 
         Assert.True(FilePermission.BackupFileFolderPermission(Folder, backup, True))
         Assert.Contains("grant Administrators:(OI)(CI)RX", IO.File.ReadAllText(backup))
+        ' Users may still read and run it, but neither write nor delete it.
+        Assert.Contains("deny Users:(OI)(CI)WD", IO.File.ReadAllText(backup))
         FilePermission.RestoreFileFolderPermission(Folder)
         Assert.True(FilePermission.RestoreFileFolderPermissionFromBackup(Folder, backup))
         Assert.False(FilePermission.BackupFileFolderPermission(Missing, backup))
@@ -108,6 +110,26 @@ Public Class ParseFilePathTests
     End Sub
 
     <Fact>
+    Public Sub CheckFixPutsTheSystemFolderBeforeTheMachinesOwnPath()
+        Const EnvironmentKey As String = "SYSTEM\CurrentControlSet\Control\Session Manager\Environment"
+        Dim processPath As String = Environment.GetEnvironmentVariable("PATH")
+        Registry.LocalMachine.CreateSubKey(EnvironmentKey).SetValue("Path", "%ProgramFiles%\Tool", RegistryValueKind.ExpandString)
+        Environment.SetEnvironmentVariable("PATH", Folder)
+        Try
+            ParseFilePath.CheckFixEnvironmentVariablesPathAndEXT()
+        Finally
+            Environment.SetEnvironmentVariable("PATH", processPath)
+        End Try
+
+        Using key = Registry.LocalMachine.OpenSubKey(EnvironmentKey, True)
+            ' The process's own entries stay out, and the value stays expandable.
+            Assert.Equal("%SystemRoot%\System32;%ProgramFiles%\Tool", key.GetValue("Path", Nothing, RegistryValueOptions.DoNotExpandEnvironmentNames))
+            Assert.Equal(RegistryValueKind.ExpandString, key.GetValueKind("Path"))
+            key.DeleteValue("Path")
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FilePatternMatchesAWholePath()
         ' The pattern's result passes through GetLongPathName (see above), so it is checked here
         ' as GetFileImagePathFromCommandLine applies it.
@@ -118,7 +140,7 @@ End Class
 
 Public Class FileOperateTests
     <Fact>
-    Public Sub ShellMoveOfTheContentsStripsTheTrailingBackslash()
+    Public Sub ShellMoveOfTheContentsStripsTheTrailingBackslashAndEndsBothLists()
         Dim target As String = Path.Combine(TempFolder(), "to")
         ' The shell call itself needs Windows; what it was given is left in the shared structure.
         Assert.ThrowsAny(Of Exception)(Function() FileOperate.ShellMove("D:\src\", target, False, False))
@@ -126,6 +148,7 @@ Public Class FileOperateTests
         Dim field = GetType(FileOperate).GetField("SHFileOp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
         Dim op As Object = field.GetValue(Nothing)
         Assert.Equal("D:\src\*" & ChrW(0), op.GetType().GetField("pFrom").GetValue(op))
+        Assert.Equal(target & ChrW(0), op.GetType().GetField("pTo").GetValue(op))
         Assert.True(Directory.Exists(target))
     End Sub
 End Class
