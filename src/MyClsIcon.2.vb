@@ -131,13 +131,16 @@ Public Class MyClsIcon
             Else
                 Call SHGetFileInfo(FileName, 0, info, SizeOf(info), IconFlags.IconFlag Or IconFlags.NoFlags)
             End If
-            ico = Icon.FromHandle(info._hIcon)
+            ' The returned Icon is a clone, since the FromHandle wrapper does not own the shell's
+            ' handle, which is destroyed here.
+            ico = CType(Icon.FromHandle(info._hIcon).Clone(), Icon)
+            DestroyIcon(CInt(info._hIcon))
             ' An empty SaveIconPath means nothing is written. The file receives the icon exactly
             ' as the shell returned it, before any scaling.
             If Not SaveIconPath = "" Then
-                Dim fs As New FileStream(SaveIconPath, FileMode.Create)
-                ico.Save(fs)
-                fs.Close()
+                Using fs As New FileStream(SaveIconPath, FileMode.Create)
+                    ico.Save(fs)
+                End Using
             End If
         Catch ex As Exception
 
@@ -264,7 +267,8 @@ Public Class MyClsIcon
             Else
                 Call SHGetFileInfo(FolderPath, 0, info, SizeOf(info), IconFlags.IconFlag Or IconFlags.SmallIconFlag)
             End If
-            ico = Icon.FromHandle(info._hIcon)
+            ico = CType(Icon.FromHandle(info._hIcon).Clone(), Icon)
+            DestroyIcon(CInt(info._hIcon))
         Catch ex As Exception
 
         End Try

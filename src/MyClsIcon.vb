@@ -95,14 +95,17 @@ ByVal nIcons As Integer) As Integer
 
             End If
 
-            k = Icon.FromHandle(shinfo.hIcon)
+            ' Icon.FromHandle does not own the shell's handle, so a clone is kept and the handle
+            ' destroyed.
+            k = CType(Icon.FromHandle(shinfo.hIcon).Clone(), Icon)
+            DestroyIcon(shinfo.hIcon)
 
             ' An empty SaveIconPath means no file; otherwise FileMode.Create replaces any existing
             ' file at that path.
             If SaveIconPath <> "" Then
-                Dim fs5 As New FileStream(SaveIconPath, FileMode.Create)
-                k.Save(fs5)
-                fs5.Close()
+                Using fs5 As New FileStream(SaveIconPath, FileMode.Create)
+                    k.Save(fs5)
+                End Using
             End If
 
         Catch ex As Exception
@@ -262,7 +265,8 @@ ByVal nIcons As Integer) As Integer
 
             End If
 
-            k = Icon.FromHandle(shinfo.hIcon)
+            k = CType(Icon.FromHandle(shinfo.hIcon).Clone(), Icon)
+            DestroyIcon(shinfo.hIcon)
 
         Catch ex As Exception
 

@@ -114,8 +114,9 @@ Public Class ShellShortcut
             ' ExtractIcon needs an instance handle; this assembly's module handle is passed.
             Dim hInst As IntPtr = Marshal.GetHINSTANCE(Me.GetType.Module)
             Dim hIcon As IntPtr = NativeMethods.ExtractIcon(hInst, buffer.ToString, IconIndex)
-            ' Zero means no icon was found at the stored location.
-            If hIcon.ToInt32() = 0 Then Return Nothing
+            ' Zero means no icon was found at the stored location, and one that the file there is
+            ' not an executable, library or icon file.
+            If hIcon.ToInt32() = 0 OrElse hIcon.ToInt32() = 1 Then Return Nothing
             Dim icoTmp As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
             ' Icon.FromHandle does not own the handle, so a clone is kept and both the wrapper and
             ' native handle are freed before returning; the caller must dispose the result.
