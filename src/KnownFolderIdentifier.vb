@@ -100,7 +100,7 @@ Public Class KnownFolderIdentifier
     Public Shared ReadOnly PublicGameTasks As New Guid("{DEBF2536-E1A8-4c59-B6A2-414586476AEA}")
     Public Shared ReadOnly GameTasks As New Guid("{054FAE61-4DD8-4787-80B6-090220C4B700}")
     Public Shared ReadOnly SavedGames As New Guid("{4C5C32FF-BB9D-43b0-B5B4-2D72E54EAAA4}")
-    Public Shared ReadOnly Games As New Guid("{7B0DB17D-9CD2-4A93-9733-46CC89022E7C}")
+    Public Shared ReadOnly Games As New Guid("{CAC52C1A-B53D-4edc-92D7-6B2E8AC19434}")
     Public Shared ReadOnly RecordedTV As New Guid("{bd85e001-112e-431e-983b-7b15ac09fff1}")
     Public Shared ReadOnly SEARCH_MAPI As New Guid("{98ec0e18-2098-4d44-8644-66979315a281}")
     Public Shared ReadOnly SEARCH_CSC As New Guid("{ee32e446-31ca-4aba-814f-a5ebd2fd6d5e}")

@@ -258,9 +258,9 @@ Public Class KnownFolderManager
             Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & StringTable.GetString(2017)).SetValue("", StringTable.GetString(2106))
             Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & StringTable.GetString(2183)).SetValue("", StringTable.GetString(2274))
 
-            ' Worked value: &HF080004D - &H10000000 - 1 = &HE080004C. CLng keeps the hex strings
-            ' positive.
-            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & "\ShellFolder").SetValue("Attributes", CLng("&HF080004D") - CLng("&H10000000") - 1, Microsoft.Win32.RegistryValueKind.DWord)
+            ' Worked value: &HF080004D - &H10000000 - 1 = &HE080004C. As Integer literals the hex
+            ' values are negative, so the result fits the signed 32 bits a DWORD is written from.
+            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & "\ShellFolder").SetValue("Attributes", &HF080004D - &H10000000 - 1, Microsoft.Win32.RegistryValueKind.DWord)
             Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & "\ShellFolder").SetValue(StringTable.GetString(2418), "")
             Microsoft.Win32.Registry.ClassesRoot.CreateSubKey("CLSID\" & ClassID & "\ShellFolder").SetValue(StringTable.GetString(2457), "")
             Return True

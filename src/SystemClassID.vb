@@ -36,7 +36,7 @@ Public Class SystemClassID
     Public Const BitLockerDriveEncryption = "{D9EF8727-CAC2-4e60-809E-86F80A666C91}"
     Public Const BluetoothDevices = "{28803F59-3A75-4058-995F-4EE5503B023C}"
 
-    Public Const Briefcase = "{85BBD920-42AO-1069-A2E4-08002B30309D}"
+    Public Const Briefcase = "{85BBD920-42A0-1069-A2E4-08002B30309D}"
     Public Const ColorManagement = "{B2C761C6-29BC-4f19-9251-E6195265BAF1}"
     ''' <summary>
     ''' This value is the key used in the registry sample placed above GetClassInfoTip, whose
@@ -96,7 +96,7 @@ Public Class SystemClassID
     Public Const Flip3D = "{3080F90E-D7AD-11D9-BD98-0000947B0257}"
     Public Const FolderOptions = "{6DFD7C5C-2451-11d3-A299-00C04F8EF6AF}"
     Public Const FontSettings = "{93412589-74D4-4E4E-AD0E-E0CB621440FD}"
-    Public Const Fonts = "{BD84B380-8CA2-1069-AB1D-08000948534}"
+    Public Const Fonts = "{BD84B380-8CA2-1069-AB1D-08000948F534}"
     Public Const GameControllers = "{259EF4B1-E6C9-4176-B574-481532C9BCE8}"
     Public Const GamesExplorer = "{ED228FDF-9EA8-4870-83b1-96b02CFE0D52}"
     Public Const GetPrograms = "{15eae92e-f17a-4431-9f28-805e482dafd4}"
@@ -166,8 +166,8 @@ Public Class SystemClassID
     ' VerticalResolution =900 HorizontalResolution =1600 CLSID ={E7DE9B1A-7533-4556-9484-B26FB486475E} LocalizedString =@netshell.dll,-1000
     Public Const NetworkMap = "{E7DE9B1A-7533-4556-9484-B26FB486475E}"
 
-    ' VerticalResolution =900 HorizontalResolution =1600 CLSID ={208D2C60-3AEA-1069-A2D7-O8002B30309D} =My Network Places
-    Public Const NetworkNeighborhood = "{208D2C60-3AEA-1069-A2D7-O8002B30309D}"
+    ' VerticalResolution =900 HorizontalResolution =1600 CLSID ={208D2C60-3AEA-1069-A2D7-08002B30309D} =My Network Places
+    Public Const NetworkNeighborhood = "{208D2C60-3AEA-1069-A2D7-08002B30309D}"
 
     ' VerticalResolution =900 HorizontalResolution =1600 CLSID ={208D2C60-3AEA-1069-A2D7-08002B30309D} =Network /
     Public Const Network_WorkGroup_Places = "{208D2C60-3AEA-1069-A2D7-08002B30309D}"
@@ -436,7 +436,9 @@ Public Class GetClassInfoFromClassID
                 End If
             End If
             ' The empty-string default covers a key that exists but has no default value.
-            Return SubKey.GetValue("", "").ToString()
+            Dim FilePath As String = SubKey.GetValue("", "").ToString()
+            SubKey.Close()
+            Return FilePath
         Catch ex As Exception
 
         End Try
@@ -467,6 +469,7 @@ Public Class GetClassInfoFromClassID
             DefaultValue = SubKey.GetValue("", "").ToString
             Dim SysDisplayName = SubKey.GetValue(SystemDisplayName, "").ToString
             Dim LocalizedStr = SubKey.GetValue(LocalizedString, "").ToString
+            SubKey.Close()
             ' Preference order is SystemDisplayName, then LocalizedString, each used only when it
             ' starts with IndirectString. Otherwise the default value goes to the resolver as is.
             ' For AutoPlay, whose LocalizedString is noted above its constant as a shell32.dll
@@ -506,6 +509,7 @@ Public Class GetClassInfoFromClassID
                 End If
             End If
             Dim Value = SubKey.GetValue("", "").ToString
+            SubKey.Close()
             If Value <> "" Then
                 ' When the value starts with IndirectString, its first character is removed before
                 ' splitting. The same three steps repeat in GetClassIconPath and
@@ -542,6 +546,7 @@ Public Class GetClassInfoFromClassID
                 End If
             End If
             Dim Value = SubKey.GetValue("", "").ToString
+            SubKey.Close()
             If Value <> "" Then
                 If Value.StartsWith(IndirectString) Then
                     Value = Value.Remove(0, 1)
@@ -571,6 +576,7 @@ Public Class GetClassInfoFromClassID
                 End If
             End If
             Dim Value = SubKey.GetValue("", "").ToString
+            SubKey.Close()
             If Value <> "" Then
                 If Value.StartsWith(IndirectString) Then
                     Value = Value.Remove(0, 1)
@@ -604,6 +610,7 @@ Public Class GetClassInfoFromClassID
                 End If
             End If
             Dim Value = SubKey.GetValue(InfoTipString, "").ToString
+            SubKey.Close()
             If Value <> "" Then
 
                 If Value.StartsWith(IndirectString) Then
@@ -628,6 +635,7 @@ Public Class GetClassInfoFromClassID
             ' GetValue returns Object, and assigning it to the String RetVal relies on implicit
             ' narrowing, which compiles only with Option Strict Off.
             RetVal = SubKey.GetValue(ApplicationNameString, "")
+            SubKey.Close()
             Return RetVal
         Catch ex As Exception
 
@@ -653,7 +661,9 @@ Public Class GetClassInfoFromClassID
                 Try
                     ' Each name listed under IconView is looked up under HKEY, not under IconView
                     ' itself, so only names that also exist as class keys there can match.
-                    AppName = Registry.ClassesRoot.OpenSubKey(HKEY & ClassID).GetValue(ApplicationNameString, "").ToString
+                    Using ClassKey As RegistryKey = Registry.ClassesRoot.OpenSubKey(HKEY & ClassID)
+                        AppName = ClassKey.GetValue(ApplicationNameString, "").ToString
+                    End Using
                 Catch ex As Exception
 
                 End Try

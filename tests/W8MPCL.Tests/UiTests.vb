@@ -208,5 +208,9 @@ Public Class SystemClassIdTests
         Assert.False(ConstantInClass.IsConstantValue(GetType(SystemClassID), Id))
         Assert.Equal("Computer", ConstantInClass.GetConstantName(GetType(SystemClassID), SystemClassID.Computer.ToUpper))
         Assert.Equal("", ConstantInClass.GetConstantName(GetType(SystemClassID), Id))
+        ' A key under HKEY_CLASSES_ROOT\CLSID is named by a well-formed CLSID.
+        For Each constant In GetType(SystemClassID).GetFields().Where(Function(f) f.IsLiteral)
+            Assert.True(Guid.TryParseExact(CStr(constant.GetValue(Nothing)), "B", Nothing), constant.Name)
+        Next
     End Sub
 End Class
