@@ -35,7 +35,7 @@ Public Class DetectWindowsVersion
             Case "Win32Windows"
                 Select Case OS.Version.Minor
                     Case 0
-                        Return "Windows Vista"
+                        Return "Windows 95"
                     Case 10
                         If OS.Version.Revision.ToString = "2222" Then
                             Return "Windows 98 Second Edition"
@@ -100,8 +100,9 @@ Public Class DetectWindowsVersion
     ''' </summary>
     Public Shared Function IsWindows8Point1() As Boolean
         Try
-            Dim rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("HARDWARE\DESCRIPTION\System\BIOS")
-            If rk.GetValue("BIOSVersion") = "INTEL - 6222004" Then Return True
+            Using rk As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("HARDWARE\DESCRIPTION\System\BIOS")
+                If rk.GetValue("BIOSVersion") = "INTEL - 6222004" Then Return True
+            End Using
         Catch ee As Exception
 
         End Try

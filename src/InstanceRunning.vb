@@ -27,11 +27,14 @@ Public Class InstanceRunning
             For Each t In pc
                 ' Retour du processus s'il existe
                 If t.Id <> p.Id Then
-                    ' Reading MainModule of a process from another user or bitness throws; the
-                    ' catch ends the search, so no other copy is reported.
-                    If p.MainModule.FileVersionInfo.CompanyName = t.MainModule.FileVersionInfo.CompanyName Then
-                        Return t
-                    End If
+                    ' Reading MainModule of a process from another user or bitness throws; that
+                    ' process is skipped and the search goes on.
+                    Try
+                        If p.MainModule.FileVersionInfo.CompanyName = t.MainModule.FileVersionInfo.CompanyName Then
+                            Return t
+                        End If
+                    Catch exx As Exception
+                    End Try
                 End If
             Next
         Catch exx As Exception

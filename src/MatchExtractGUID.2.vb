@@ -10,7 +10,7 @@ Public Class MatchExtractGUID
         Try
             ' The match is case-sensitive and unanchored, so a GUID anywhere in the text counts. A
             ' Nothing input throws and yields False.
-            Dim Pattern As String = "[A-F]{8}-([A-F]{4}-){3}[A-F]{12}"
+            Dim Pattern As String = "[A-F0-9]{8}-([A-F0-9]{4}-){3}[A-F0-9]{12}"
             Return Regex.IsMatch(InputString, Pattern)
         Catch ex As Exception
             Return False
@@ -28,11 +28,11 @@ Public Class MatchExtractGUID
         Try
             Dim Pattern As String
             If Not Brance Then
-                Pattern = "[A-F]{8}-([A-F]{4}-){3}[A-F]{12}"
+                Pattern = "[A-F0-9]{8}-([A-F0-9]{4}-){3}[A-F0-9]{12}"
             Else
                 ' These braces cannot form a quantifier, so the regex matches them literally and
                 ' includes them in the result.
-                Pattern = "{[A-F]{8}-([A-F]{4}-){3}[A-F]{12}}"
+                Pattern = "{[A-F0-9]{8}-([A-F0-9]{4}-){3}[A-F0-9]{12}}"
             End If
             ' No match yields an empty string. So does a Nothing input, through the empty Catch.
             c = Regex.Match(InputString, Pattern, RegexOptions.IgnoreCase).ToString

@@ -23,9 +23,9 @@ Public Class FindSearchEngine
     Public Shared Sub FindByGoogle(ByVal QueryString As String)
         Try
             Dim cultureName As String = Threading.Thread.CurrentThread.CurrentCulture.Name
-            ' The current culture name becomes part of the host name. Any failure to start the
-            ' browser is ignored.
-            System.Diagnostics.Process.Start("http://www.google." + cultureName + "/search?q=" + QueryString + "&ie=utf-8&oe=utf-8")
+            ' The current culture name sets the page's language, and the query is escaped so that
+            ' spaces and ampersands stay part of it. Any failure to start the browser is ignored.
+            System.Diagnostics.Process.Start("http://www.google.com/search?hl=" + cultureName + "&q=" + Uri.EscapeDataString(QueryString) + "&ie=utf-8&oe=utf-8")
         Catch ex As Exception
         End Try
     End Sub
@@ -144,6 +144,7 @@ Public Class ShowHelpTip
             rk.DeleteValue("SetColor2", False)
             rk.DeleteValue("SetForeColor", False)
             rk.DeleteValue("SetBorderColor", False)
+            rk.Close()
         Catch ex As Exception
 
         End Try
@@ -260,23 +261,29 @@ Public Class TaskScheduler
                 task = scheduler.OpenTask(taskName)
 
                 ' Paths and arguments are compared without regard to case. A task with the right
-                ' path but other arguments does not stop the search.
-                If task.ApplicationName.ToLower = FilePath.ToLower Then
-                    If DetectArguments Then
-                        If task.Parameters.ToLower = Arguments.ToLower Then
-                            Return True
+                ' path but other arguments does not stop the search. Each task is closed once read.
+                Try
+                    If task.ApplicationName.ToLower = FilePath.ToLower Then
+                        If DetectArguments Then
+                            If task.Parameters.ToLower = Arguments.ToLower Then
+                                Return True
+                            Else
+                                Continue For
+                            End If
                         Else
-                            Continue For
+                            Return True
                         End If
-                    Else
-                        Return True
                     End If
-                End If
+                Finally
+                    task.Close()
+                End Try
             Next
         Catch ex As Exception
             ' Any scheduler error counts as "not found". A loop with no match also ends with
             ' False.
             Return False
+        Finally
+            scheduler.Dispose()
         End Try
 
     End Function
