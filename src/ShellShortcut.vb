@@ -25,14 +25,14 @@ Public Class ShellShortcut
     Private Const MAX_PATH As Integer = 260
     Private Const INFOTIPSIZE As Integer = &H400
     Private Const SW_SHOWMINIMIZED As Integer = 2
-    Private Const SWW_MAXIMIZE As Integer = 3
+    Private Const SW_MAXIMIZE As Integer = 3
     Private Const SW_SHOWMINNOACTIVE As Integer = 7
     Private Const SW_NORMAL As Integer = 1
 #End Region
 
 #Region " Variable "
-    Private _link As ShellLinkObject
-    Private _linked As IShellLink
+    Private _link As IShellLinkW
+    Private _linkDataList As IShellLinkDataList
     Private _linkfile As String
 #End Region
 
@@ -75,7 +75,7 @@ Public Class ShellShortcut
             Dim buffer As New System.Text.StringBuilder(MAX_PATH)
             Dim fd As FindFileData
             ' FindFileData is only an output argument here; only the path text is used.
-            _link.GetPath(buffer, buffer.Capacity, fd, FlagOptions.SecondOption)
+            _link.GetPath(buffer, buffer.Capacity, fd, FlagOptions.SLGP_UNCPRIORITY)
             Return buffer.ToString
         End Get
         Set(ByVal value As String)
@@ -135,7 +135,7 @@ Public Class ShellShortcut
             Select Case Cmd
                 Case SW_SHOWMINIMIZED, SW_SHOWMINNOACTIVE
                     Return ProcessWindowStyle.Minimized
-                Case SWW_MAXIMIZE
+                Case SW_MAXIMIZE
                     Return ProcessWindowStyle.Maximized
                 Case Else
                     Return ProcessWindowStyle.Normal
@@ -151,7 +151,7 @@ Public Class ShellShortcut
                     ' as Minimized.
                     Cmd = SW_SHOWMINNOACTIVE
                 Case ProcessWindowStyle.Maximized
-                    Cmd = SWW_MAXIMIZE
+                    Cmd = SW_MAXIMIZE
                 Case Else
                     ' Hidden has no mapping and throws.
                     Throw New ArgumentException("Invalid ProcessWindowStyle.")
@@ -199,7 +199,7 @@ Public Class ShellShortcut
 #Region " Function "
     Private Function GetFlag(ByVal Flag As LinkFlags) As Boolean
         Dim uiFlags As UInteger
-        Me._linked.GetFlags(uiFlags)
+        Me._linkDataList.GetFlags(uiFlags)
         ' True only when every bit of Flag is set.
         Return (uiFlags And Flag) = Flag
     End Function
@@ -215,12 +215,13 @@ Public Class ShellShortcut
     Private Property MyFlags() As LinkFlags
         Get
             Dim uiFlags As UInteger
-            ' Flags are read through IShellLink, a second interface on the same COM object.
-            Me._linked.GetFlags(uiFlags)
+            ' Flags are read through IShellLinkDataList, a second interface on the same COM
+            ' object.
+            Me._linkDataList.GetFlags(uiFlags)
             Return CType(uiFlags, LinkFlags)
         End Get
         Set(ByVal value As LinkFlags)
-            Me._linked.SetFlags(CUInt(value))
+            Me._linkDataList.SetFlags(CUInt(value))
         End Set
     End Property
 #End Region
@@ -233,7 +234,8 @@ Public Class ShellShortcut
     Private Sub Dispose() Implements IDisposable.Dispose
         If Me._link Is Nothing Then Exit Sub
         Marshal.ReleaseComObject(Me._link)
-        ' The instance must not be used after this, since _linked refers to the released object.
+        ' The instance must not be used after this, since _linkDataList refers to the released
+        ' object.
         Me._link = Nothing
     End Sub
 #End Region
@@ -244,8 +246,8 @@ Public Class ShellShortcut
         Dim persist As IPersistFile
         Dim link As Type = Type.GetTypeFromCLSID(shell)
         ' Both fields hold the same new COM object through different interfaces.
-        Me._link = CType(Activator.CreateInstance(link), ShellLinkObject)
-        Me._linked = CType(Me._link, IShellLink)
+        Me._link = CType(Activator.CreateInstance(link), IShellLinkW)
+        Me._linkDataList = CType(Me._link, IShellLinkDataList)
         Me._linkfile = linkPath
         ' A path that does not exist yet leaves an empty link that Save will create; mode 0 opens
         ' an existing file read-only.

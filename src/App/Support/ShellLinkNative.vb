@@ -2,12 +2,12 @@ Imports System.Runtime.InteropServices
 Imports System.Text
 Namespace Global.App.Support
 ''' <summary>
-''' The shell link COM interfaces as Windows defines them, for ShellShortcut: ShellLinkObject is
-''' IShellLinkW, IShellLink is IShellLinkDataList (where the link flags live) and IPersistFile loads
-''' and saves the .lnk file. Method order follows the native vtables.
+''' The shell link COM interfaces as Windows defines them, for ShellShortcut: IShellLinkW,
+''' IShellLinkDataList (where the link flags live) and IPersistFile, which loads and saves the .lnk
+''' file. Method order follows the native vtables.
 ''' </summary>
 <ComImport(), Guid("000214F9-0000-0000-C000-000000000046"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface ShellLinkObject
+Friend Interface IShellLinkW
     Sub GetPath(<Out(), MarshalAs(UnmanagedType.LPWStr)> pszFile As StringBuilder, cchMaxPath As Integer, <Out()> ByRef pfd As FindFileData, fFlags As FlagOptions)
     Sub GetIDList(<Out()> ByRef ppidl As IntPtr)
     Sub SetIDList(pidl As IntPtr)
@@ -29,7 +29,7 @@ Friend Interface ShellLinkObject
 End Interface
 
 <ComImport(), Guid("45e2b4ae-b1c3-11d0-b92f-00a0c90312e1"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)>
-Friend Interface IShellLink
+Friend Interface IShellLinkDataList
     Sub AddDataBlock(pDataBlock As IntPtr)
     Sub CopyDataBlock(dwSig As UInteger, <Out()> ByRef ppDataBlock As IntPtr)
     Sub RemoveDataBlock(dwSig As UInteger)
@@ -65,12 +65,12 @@ Friend Structure FindFileData
 End Structure
 
 ''' <summary>
-''' GetPath's SLGP_ flags: short path, UNC priority, raw path.
+''' GetPath's SLGP_ flags.
 ''' </summary>
 Friend Enum FlagOptions
-    FirstOption = &H1
-    SecondOption = &H2
-    ThirdOption = &H4
+    SLGP_SHORTPATH = &H1
+    SLGP_UNCPRIORITY = &H2
+    SLGP_RAWPATH = &H4
 End Enum
 
 ''' <summary>
