@@ -183,7 +183,7 @@ Public Class ShowHelpTip
                 Dim IconSize As Integer = 16
                 ' The icon is 16 scaled by the DPI factor, so a factor of 1.5 gives 24.
                 Dim dpiIconSize As Integer = CInt(IconSize * DPI.GetDPIScale())
-                .CaptionImage = MyClsIcon.ResizeImage(App.Support.ImageResources.BalloonTip24, dpiIconSize, dpiIconSize)
+                .CaptionImage = MyClsIcon.ResizeImage(My.Resources.BalloonTip24, dpiIconSize, dpiIconSize)
 
             Else
                 MsgOffset = 12

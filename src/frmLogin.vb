@@ -24,7 +24,7 @@ Public Class frmLogin
             RegistryKeys.RegistryChecked = True
             Me.Hide()
         Else
-            MessageBox.Show(My.Resources.msgPasswordIsWrong, AppMetadata.AppInfo.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(My.Resources.msgPasswordIsWrong, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
             PwdErrorCount += 1
             ' The third wrong password refuses access just as Exit does; the count lives on this
             ' form instance.
