@@ -29,10 +29,10 @@ Public Class MyClsIcon
         SmallIconFlag = &H1
         NoFlags = &H0
         IconFlag = &H100
-        SystemIconIndexFlag = &H200
-        LinkOverlayFlag = &H400
-        OpenIconFlag = &H4000
-        AttributesFlag = &H10
+        DisplayNameFlag = &H200
+        TypeNameFlag = &H400
+        SystemIconIndexFlag = &H4000
+        UseFileAttributesFlag = &H10
     End Enum
     ''' <summary>
     ''' 说明SHGetFileInfo函数的SHFILEINFO结构
@@ -42,7 +42,7 @@ Public Class MyClsIcon
     Private Structure ShellFileInfo
         Dim _hIcon As IntPtr
         Dim _iIcon As Integer
-        Dim _iIconIndex As Integer
+        Dim _dwAttributes As Integer
         <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=260)> Dim _szDisplayName As String
         <MarshalAs(UnmanagedType.ByValTStr, sizeconst:=80)> Dim _szTypeName As String
     End Structure

@@ -4,83 +4,83 @@ Public Class RefreshSettings
     ''' 后面 2 个参数的值。如果设置为 uFlagsSHCNF_PATHDWORD，请同时指出dwItem1定义的路径。
     ''' </summary>
     ''' <remarks></remarks>
-    Private Enum ShowCommand As Integer
-        Hide = 0
+    Private Enum SHCN_ItemFlags As Integer
+        SHCNF_IDLIST = &H0
 
         ''' <summary>
         ''' dwItem1 包含指向以 null 结尾的文件或文件夹路径缓冲区的指针
         ''' </summary>
         ''' <remarks></remarks>
-        ShowNormal = &H1
+        SHCNF_PATHA = &H1
 
-        ShowMinimized = &H2
+        SHCNF_PRINTERA = &H2
 
-        ShowMaximized = &H3
+        SHCNF_DWORD = &H3
 
-        ShowDefault = &H5
+        SHCNF_PATHW = &H5
 
-        MinimizeNoActivate = &H6
+        SHCNF_PRINTERW = &H6
 
-        ForceMinimize = &HFF
+        SHCNF_TYPE = &HFF
 
-        AsyncShow = &H1000
+        SHCNF_FLUSH = &H1000
 
         ''' <summary>
         ''' 通知接收者在处理事件之前不应等待返回
         ''' </summary>
         ''' <remarks></remarks>
-        RestoreNoActivate = &H2000
+        SHCNF_FLUSHNOWAIT = &H2000
 
-        ShowNoActivate = &H5
+        SHCNF_PATH = &H5
 
-        ShowMinNoActivate = &H6
+        SHCNF_PRINTER = &H6
     End Enum
     ''' <summary>
     '''  标志，指示事件发生。或其中两个或多个︰要发送任何通知，只需指定其中一个SHCNE值。
     ''' </summary>
     ''' <remarks></remarks>
-    Private Enum ShellFlags As Integer
-        FlagOne = &H1
-        FlagTwo = &H2 '创建项目和 PIDL 的名称作为指向参数 dwItem1 中的 SHITEMID 结构的指针。 PIDL 完全指定创建的父文件夹的项目。 不设置参数 dwItem2。
+    Private Enum SHCN_EventIDs As Integer
+        SHCNE_RENAMEITEM = &H1
+        SHCNE_CREATE = &H2 '创建项目和 PIDL 的名称作为指向参数 dwItem1 中的 SHITEMID 结构的指针。 PIDL 完全指定创建的父文件夹的项目。 不设置参数 dwItem2。
         ''' <summary>
         ''' 包含 PIDL 参数 dwItem1 中指定的对象子级从父文件夹中删除，并包含 PIDL 中指定的对象的名称作为指向参数 dwItem1 中的 SHITEMID 结构的指针。所述 PIDL 的完全指定的项目被移除的子文件夹。 不设置参数 dwItem2。
         ''' </summary>
         ''' <remarks></remarks>
-        FlagFour = &H4
-        FlagEight = &H8
-        FlagSixteen = &H10
-        FlagThirtyTwo = &H20
-        FlagSixtyFour = &H40
-        FlagOneTwentyEight = &H80
-        FlagTwoFiftySix = &H100
-        FlagFiveTwelve = &H200
-        FlagOneThousandTwentyFour = &H400
+        SHCNE_DELETE = &H4
+        SHCNE_MKDIR = &H8
+        SHCNE_RMDIR = &H10
+        SHCNE_MEDIAINSERTED = &H20
+        SHCNE_MEDIAREMOVED = &H40
+        SHCNE_DRIVEREMOVED = &H80
+        SHCNE_DRIVEADD = &H100
+        SHCNE_NETSHARE = &H200
+        SHCNE_NETUNSHARE = &H400
         ''' <summary>
         ''' 例如，具有脱机内容的共享或连接的网络驱动器可通过此事件消息通知此事件的外壳程序，以用脱机文件图标标记它。 指定 dwItem1 指向具有附加 SFGAO_OFFLINE 属性的对象的 pidl，并且 dwItem2 指向不具有附加 SFGAO_OFFLINE 属性的 pidl。
         ''' </summary>
         ''' <remarks></remarks>
-        FlagTwoThousandFortyEight = &H800
+        SHCNE_ATTRIBUTES = &H800
         ''' <summary>
         ''' 更新其子文件夹中的项目，，以及那些在程序标准对话框文件顶级命名空间中查看文件夹时程序可打开对话框。
         ''' </summary>
         ''' <remarks></remarks>
-        FlagFourThousandNinetySix = &H1000
+        SHCNE_UPDATEDIR = &H1000
         ''' <summary>
         ''' 更新 dwItem1 的父文件夹中的对象。
         ''' </summary>
         ''' <remarks></remarks>
-        FlagEightThousandOneNinetyTwo = &H2000
-        FlagSixteenThousandFourHundredEightyFour = &H4000
-        FlagThirtyTwoThousandSevenHundredSixtyEight = &H8000
-        FlagSixtyFiveThousandFiveHundredThirtySix = &H10000
-        FlagOneHundredThirtyOneThousandSeventyTwo = &H20000
-        FlagTwoHundredSixtyTwoThousandOneFortyFour = &H40000
-        FlagSixtySevenMillion = &H4000000
-        FlagOneHundredThirtyFourMillion = &H8000000
-        FlagCombinedOne = &H2381F
-        FlagCombinedTwo = &HC0581E0
-        FlagAllBits = &H7FFFFFFF '所有事件
-        FlagSignBit = &H80000000 '中断前面的事件处理程序选中多个属性共享插值提供。只能通过 SHChangeNotifyRegister 发送到处理程序。如果接收方不能处理插值通知，则它应该结束并寻找自己。
+        SHCNE_UPDATEITEM = &H2000
+        SHCNE_SERVERDISCONNECT = &H4000
+        SHCNE_UPDATEIMAGE = &H8000
+        SHCNE_DRIVEADDGUI = &H10000
+        SHCNE_RENAMEFOLDER = &H20000
+        SHCNE_FREESPACE = &H40000
+        SHCNE_EXTENDED_EVENT = &H4000000
+        SHCNE_ASSOCCHANGED = &H8000000
+        SHCNE_DISKEVENTS = &H2381F
+        SHCNE_GLOBALEVENTS = &HC0581E0
+        SHCNE_ALLEVENTS = &H7FFFFFFF '所有事件
+        SHCNE_INTERRUPT = &H80000000 '中断前面的事件处理程序选中多个属性共享插值提供。只能通过 SHChangeNotifyRegister 发送到处理程序。如果接收方不能处理插值通知，则它应该结束并寻找自己。
     End Enum
     ''' <summary>
     ''' 向外壳程序通知全局更改
@@ -97,10 +97,8 @@ Public Class RefreshSettings
     ''' <remarks></remarks>
     Public Shared Sub RefreshIcon()
         Try
-            ' The event value &H8000000 is the shell's file-association-changed event with no
-            ' items, hence the zero arguments. Only the value &H2000 of RestoreNoActivate matters
-            ' here, passed as the flags argument, not its name.
-            SHChangeNotify(ShellFlags.FlagOneHundredThirtyFourMillion, ShowCommand.RestoreNoActivate, 0, 0)
+            ' The file-association-changed event has no items, hence the zero arguments.
+            SHChangeNotify(SHCN_EventIDs.SHCNE_ASSOCCHANGED, SHCN_ItemFlags.SHCNF_FLUSHNOWAIT, 0, 0)
         Catch ex As Exception
 
         End Try
