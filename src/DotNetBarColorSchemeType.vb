@@ -12,8 +12,7 @@ Public Class DotNetBarColorSchemeType
                 ' Only names defined in eStyle are parsed, so a stale or mistyped stored value
                 ' falls back to the default.
                 If System.Array.IndexOf(System.Enum.GetNames(GetType(eStyle)), vStyleOpt) >= 0 Then
-                    Dim vStyle As eStyle = CType(System.Enum.Parse(GetType(eStyle), vStyleOpt), eStyle)
-                    Return vStyle
+                    Return CType(System.Enum.Parse(GetType(eStyle), vStyleOpt), eStyle)
                 End If
             Catch ex As Exception
             End Try
@@ -32,7 +31,6 @@ Public Class DotNetBarColorSchemeType
         End Set
     End Property
     Public Shared Sub SetDotNetBarColorSchemeStyle(ByVal StyleManagerName As StyleManager)
-        Dim vStyle As eStyle = ColorSchemeType
-        StyleManagerName.ManagerStyle = vStyle
+        StyleManagerName.ManagerStyle = ColorSchemeType
     End Sub
 End Class

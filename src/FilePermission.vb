@@ -315,10 +315,6 @@ Public Class FilePermission
     ''' entries of the items below, so Recursive changes nothing here.
     ''' </summary>
     Public Shared Function RestoreFileFolderPermissionFromBackup(ByVal FileFolderName As String, ByVal BackupTXTFileName As String, Optional ByVal Recursive As Boolean = False) As Boolean
-        Dim RecursiveSwitchArg As String = ""
-        If Recursive = True Then
-            RecursiveSwitchArg = "/T "
-        End If
         Dim FileProcess As New Process
         FileProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
         SetProcessFileName(FileProcess)
