@@ -82,7 +82,7 @@ Public Class DPI
                     Dim btni As DevComponents.DotNetBar.ButtonItem = bi
                     ' This uses the image width before it is scaled below, so it must run first.
                     ' For example, a 32 px image at 1.25 adds 8 px to the current width.
-                    Dim _Width As Integer = (btni.ImageFixedSize.Width * (_DPIScale - 1))
+                    Dim _Width As Integer = btni.ImageFixedSize.Width * (_DPIScale - 1)
                     ' The height comes from the fixed base, not the current height. For example,
                     ' 48 * 1.25 gives 60.
                     btni.FixedSize = New Size(btni.Size.Width + _Width, _BaseHeight * _DPIScale)

@@ -100,8 +100,8 @@ Public Class ParseFilePath
                 ' The result is returned only if qttask.exe exists under this machine's Program
                 ' Files folder; otherwise the value falls through to the generic handling below.
                 If strValue.ToLower.StartsWith("c:\program files\quicktime") Then
-                    If File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToString + "\QuickTime\qttask.exe") Then
-                        strValue = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles).ToString + "\QuickTime\qttask.exe"
+                    If File.Exists(Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) + "\QuickTime\qttask.exe") Then
+                        strValue = Environment.GetFolderPath(Environment.SpecialFolder.ProgramFiles) + "\QuickTime\qttask.exe"
                         Return strValue
                     End If
                 End If
@@ -385,7 +385,7 @@ Public Class ParseFilePath
     Private Shared Function GetSystemRoot() As String
         ' This takes the parent of the parent of the system directory. For example,
         ' C:\Windows\System32 gives C:\Windows, then C:\.
-        Return System.IO.Directory.GetParent(System.IO.Directory.GetParent(Environment.SystemDirectory.ToString).ToString).ToString
+        Return System.IO.Directory.GetParent(System.IO.Directory.GetParent(Environment.SystemDirectory).ToString).ToString
     End Function
 
     Public Shared Function ToLongPathName(ByVal shortName As String) As String
@@ -413,7 +413,7 @@ Public Class ParseFilePath
             SvchostPath = SvchostPath.ToLower
             If (SvchostPath.Contains(Environment.SystemDirectory.ToLower & "\svchost.ex") _
                 AndAlso Not SvchostPath.Contains(Environment.SystemDirectory.ToLower & "\svchost.exe")) Then
-                SvchostPath = (SvchostPath.Replace(Environment.SystemDirectory.ToLower & "\svchost.ex", Environment.SystemDirectory.ToLower & "\svchost.exe"))
+                SvchostPath = SvchostPath.Replace(Environment.SystemDirectory.ToLower & "\svchost.ex", Environment.SystemDirectory.ToLower & "\svchost.exe")
             End If
         Catch ex As Exception
         End Try

@@ -17,9 +17,9 @@ Public Class RegistryPermission
     ''' </summary>
     Private Shared Sub SetProcessFileName(ProcessName As Process)
         If Not Environment.Is64BitOperatingSystem Then
-            ProcessName.StartInfo.FileName = (Application.StartupPath & "\RegOwner86.exe")
+            ProcessName.StartInfo.FileName = Application.StartupPath & "\RegOwner86.exe"
         Else
-            ProcessName.StartInfo.FileName = (Application.StartupPath & "\RegOwner64.exe")
+            ProcessName.StartInfo.FileName = Application.StartupPath & "\RegOwner64.exe"
         End If
     End Sub
 
@@ -142,7 +142,7 @@ Public Class RegistryPermission
             Dim key As String = ReturnSimpleKey(MainKey)
             Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
             SetProcessFileName(ps)
-            ps.StartInfo.Arguments = ("-t """ & key & "\" & SubKey & """ -o """ & OwnerName & """")
+            ps.StartInfo.Arguments = "-t """ & key & "\" & SubKey & """ -o """ & OwnerName & """"
             ps.Start()
             ' Waits by spinning on HasExited while pumping Windows Forms messages. This keeps the
             ' UI responsive, but user events can run before this call returns.
@@ -173,7 +173,7 @@ Public Class RegistryPermission
         Try
             Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
             SetProcessFileName(ps)
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -o """ & OwnerName & """")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -o """ & OwnerName & """"
             ps.Start()
             While Not ps.HasExited
                 Application.DoEvents()
@@ -207,7 +207,7 @@ Public Class RegistryPermission
                 ' and grants it full control (:f). A failed strip skips the grant and returns
                 ' False.
                 If Not RemoveAllPermissions(key & "\" & SubKey) Then Exit Try
-                ps.StartInfo.Arguments = ("-t """ & key & "\" & SubKey & """ -o Admin -g Admin:f")
+                ps.StartInfo.Arguments = "-t """ & key & "\" & SubKey & """ -o Admin -g Admin:f"
                 Application.DoEvents()
                 ps.Start()
                 While Not ps.HasExited
@@ -242,7 +242,7 @@ Public Class RegistryPermission
             SetProcessFileName(ps)
             If Not Deny Then
                 If Not RemoveAllPermissions(RegistryKey) Then Exit Try
-                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -o Admin -g Admin:f")
+                ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -o Admin -g Admin:f"
                 Application.DoEvents()
                 ps.Start()
                 While Not ps.HasExited
@@ -274,9 +274,9 @@ Public Class RegistryPermission
             Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
             SetProcessFileName(ps)
             If FullControl Then
-                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g """ & AccountName & ":f""")
+                ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -g """ & AccountName & ":f"""
             Else
-                ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g """ & AccountName & ":r""")
+                ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -g """ & AccountName & ":r"""
             End If
             Application.DoEvents()
             ps.Start()
@@ -303,7 +303,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -r -d")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -r -d"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -313,7 +313,7 @@ Public Class RegistryPermission
                 ps.Close()
                 Return False
             End If
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -d")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -d"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -340,7 +340,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -r +d")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -r +d"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -352,7 +352,7 @@ Public Class RegistryPermission
                 ps.Close()
                 Return False
             End If
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ +d")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ +d"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -383,7 +383,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -r -d -s")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -r -d -s"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -395,7 +395,7 @@ Public Class RegistryPermission
                 ps.Close()
                 Return False
             End If
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -o """ & UserAcount & """ -s")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -o """ & UserAcount & """ -s"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -407,7 +407,7 @@ Public Class RegistryPermission
                 ps.Close()
                 Return False
             End If
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -g y:f -s")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -g y:f -s"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -419,7 +419,7 @@ Public Class RegistryPermission
                 ps.Close()
                 Return False
             End If
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -d y -s")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -d y -s"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -451,7 +451,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName & """")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -s" & Rcv & " """ & BackupTXTFileName & """"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
@@ -482,7 +482,7 @@ Public Class RegistryPermission
         Dim ps As New Process With {.StartInfo = New ProcessStartInfo With {.WindowStyle = ProcessWindowStyle.Hidden}}
         SetProcessFileName(ps)
         Try
-            ps.StartInfo.Arguments = ("-t """ & RegistryKey & """ -l" & Rcv & " """ & BackupTXTFileName & """")
+            ps.StartInfo.Arguments = "-t """ & RegistryKey & """ -l" & Rcv & " """ & BackupTXTFileName & """"
             Application.DoEvents()
             ps.Start()
             While Not ps.HasExited
